@@ -127,8 +127,8 @@ Public Class TdsSession
         Database = New SqliteConnection("Data Source=" & File)
         Database.Open()
 
-        Dim Tokens As New BinaryWriter(New MemoryStream, Encoding.Unicode)
-        Dim Change As New BinaryWriter(New MemoryStream, Encoding.Unicode)
+        Dim Tokens As New BinaryWriter(New MemoryStream)
+        Dim Change As New BinaryWriter(New MemoryStream)
         Change.Write(CByte(1))
         WriteBVarChar(Change, Name)
         WriteBVarChar(Change, "master")
@@ -141,7 +141,7 @@ Public Class TdsSession
         Change.Write(CByte(0))
         WriteToken(Tokens, &HE3, Change)
 
-        Dim Ack As New BinaryWriter(New MemoryStream, Encoding.Unicode)
+        Dim Ack As New BinaryWriter(New MemoryStream)
         Ack.Write(CByte(1))
         Ack.Write(New Byte() {&H74, 0, 0, 4}) ' TDS 7.4
         WriteBVarChar(Ack, "SQL Server stand-in")
@@ -227,7 +227,7 @@ Public Class TdsSession
 
     ''' <summary>Runs a batch on SQLite and sends its results, or an ERROR token with SQLite's message.</summary>
     Private Sub Execute(ByVal Sql As String, ByVal Parameters As Dictionary(Of String, Object), ByVal IsRpc As Boolean)
-        Dim Tokens As New BinaryWriter(New MemoryStream, Encoding.Unicode)
+        Dim Tokens As New BinaryWriter(New MemoryStream)
         Dim DoneToken As Byte = If(IsRpc, DONEINPROC, DONE)
         Try
             Using Command As New SqliteCommand(Translate(Sql), Database)
@@ -242,7 +242,7 @@ Public Class TdsSession
                 End Using
             End Using
         Catch ex As Exception
-            Tokens = New BinaryWriter(New MemoryStream, Encoding.Unicode)
+            Tokens = New BinaryWriter(New MemoryStream)
             WriteError(Tokens, 50000, 16, ex.Message)
             WriteDone(Tokens, DoneToken, DONE_ERROR, 0)
         End Try
@@ -364,14 +364,14 @@ Public Class TdsSession
     End Sub
 
     Private Sub SendError(ByVal Number As Integer, ByVal Severity As Byte, ByVal Message As String)
-        Dim Tokens As New BinaryWriter(New MemoryStream, Encoding.Unicode)
+        Dim Tokens As New BinaryWriter(New MemoryStream)
         WriteError(Tokens, Number, Severity, Message)
         WriteDone(Tokens, DONE, DONE_ERROR, 0)
         Send(Tokens)
     End Sub
 
     Private Shared Sub WriteError(ByVal Tokens As BinaryWriter, ByVal Number As Integer, ByVal Severity As Byte, ByVal Message As String)
-        Dim Body As New BinaryWriter(New MemoryStream, Encoding.Unicode)
+        Dim Body As New BinaryWriter(New MemoryStream)
         Body.Write(Number)
         Body.Write(CByte(1)) ' state
         Body.Write(Severity)
