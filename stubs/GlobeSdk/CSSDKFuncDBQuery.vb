@@ -25,8 +25,9 @@ Namespace CSSDKFuncDBQuery
             Dim NameList() As String = Names.Split(","c)
             Command.CommandText = Parts(0)
             For i As Integer = 1 To Parts.Length - 1
-                Command.CommandText &= "@" & NameList(i - 1).Trim() & Parts(i)
-                Command.Parameters.AddWithValue("@" & NameList(i - 1).Trim(), Values(i - 1))
+                Dim Name As String = "@" & NameList(i - 1).Trim()
+                Command.CommandText &= Name & Parts(i)
+                Command.Parameters.AddWithValue(Name, Values(i - 1))
             Next
             Return Execute(Command)
         End Function

@@ -285,9 +285,9 @@ Public Class TdsSession
             Reader.GetValues(Row)
             For i As Integer = 0 To Row.Length - 1
                 Dim Value As Kind = KindOf(Row(i))
-                If Kinds(i) = Kind.None OrElse Value = Kind.None Then
-                    Kinds(i) = If(Value = Kind.None, Kinds(i), Value)
-                ElseIf Kinds(i) <> Value Then
+                If Kinds(i) = Kind.None Then
+                    Kinds(i) = Value
+                ElseIf Value <> Kind.None AndAlso Value <> Kinds(i) Then
                     Kinds(i) = If(Kinds(i) < Kind.Text AndAlso Value < Kind.Text, Kind.Float, Kind.Text)
                 End If
             Next
