@@ -518,6 +518,12 @@ Public Class Service1
                         MG.Emailadres = oDBSql.vVar("mail")
                     End If
 
+                    If IsDBNull(oDBSql.vVar("telnr_werk")) Then
+                        MG.Telefoonnummer = ""
+                    Else
+                        MG.Telefoonnummer = oDBSql.vVar("telnr_werk")
+                    End If
+
                     If IsDBNull(oDBSql.vVar("telnr_werk2")) Then
                         MG.Telefoonnummer2 = ""
                     Else

@@ -23,9 +23,12 @@ Public Class ReadJobTests
 
     <Fact>
     Public Sub MedewerkerGegevensListsEmployeesOnly()
-        Sql("INSERT INTO humres (res_id, fullname, emp_type, job_title) VALUES (401, 'Els de Vries', 'E', 'Sales'), (402, 'Extern', 'X', 'Guest')")
+        Sql("INSERT INTO humres (res_id, fullname, emp_type, job_title, telnr_werk, telnr_werk2) VALUES (401, 'Els de Vries', 'E', 'Sales', '010-1', '010-2'), (402, 'Extern', 'X', 'Guest', NULL, NULL)")
         Dim Employees = Post("MedewerkerGegevens", "Modified", "").<MedGeg>
-        Assert.Equal("Sales", Employees.Single(Function(m) m.<Medewerkernummer>.Value = "401").<Functieomschrijving>.Value)
+        Dim Els = Employees.Single(Function(m) m.<Medewerkernummer>.Value = "401")
+        Assert.Equal("Sales", Els.<Functieomschrijving>.Value)
+        Assert.Equal("010-1", Els.<Telefoonnummer>.Value)
+        Assert.Equal("010-2", Els.<Telefoonnummer2>.Value)
         Assert.DoesNotContain(Employees, Function(m) m.<Medewerkernummer>.Value = "402")
     End Sub
 
