@@ -53,6 +53,9 @@ Public Class Service1
             If (Not (components) Is Nothing) Then
                 components.Dispose()
             End If
+            If MyConnection IsNot Nothing Then
+                MyConnect.Disconnect(MyConnection)
+            End If
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -1181,10 +1184,13 @@ Public Class Service1
             If myReader.Read Then
                 Picture = If(IsDBNull(myReader("Picture")), Nothing, myReader("Picture"))
             End If
+            myReader.Close()
 
         Catch ex As Exception
             LogActie(ex.Message, ISRAPPORTLINE, ISERROR)
             Picture = Nothing
+        Finally
+            myConnection.Close()
         End Try
 
         myCommand = Nothing
@@ -1953,10 +1959,13 @@ Public Class Service1
                 fname = myReader("Filename")
                 Inv = If(IsDBNull(myReader("doc")), Nothing, myReader("doc"))
             End If
+            myReader.Close()
 
         Catch ex As Exception
             LogActie(ex.Message, ISRAPPORTLINE, ISERROR)
             Inv = Nothing
+        Finally
+            myConnection.Close()
         End Try
 
         myCommand = Nothing

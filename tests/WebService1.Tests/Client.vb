@@ -33,6 +33,18 @@ Public Module Client
         End Using
     End Function
 
+    ''' <summary>How many more connections to the stand-in database are open after Method was called Times times with Fields.</summary>
+    Public Function ConnectionsLeftOpen(ByVal Times As Integer, ByVal Method As String, ByVal ParamArray Fields() As String) As Integer
+        ' In /proc/net/tcp the third column is the remote address as hex IP:PORT (14330 = 37FA), the fourth the state (01 established).
+        Dim Open = Function() File.ReadLines("/proc/net/tcp").Select(Function(l) l.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)).
+                                  Count(Function(c) c(2).EndsWith(":37FA") AndAlso c(3) = "01")
+        Dim Before As Integer = Open()
+        For i As Integer = 1 To Times
+            Post(Method, Fields)
+        Next
+        Return Open() - Before
+    End Function
+
     ''' <summary>A SOAP 1.1 call whose body is Request; the method's result element.</summary>
     Public Function Soap(ByVal Request As XElement) As XElement
         Dim Envelope As XElement = <soap:Envelope xmlns:soap="http://schemas.xmlsoap.org/soap/envelope/"><soap:Body><%= Request %></soap:Body></soap:Envelope>

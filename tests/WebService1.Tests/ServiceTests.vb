@@ -30,6 +30,7 @@ Public Class ServiceTests
 
         Assert.Contains(Post("GetPicture", "Article", "", "Article2", "", "Article3", "", "Article4", "", "Article5", "", "Article6", "",
                              "Article7", "", "Article8", "", "Article9", "", "Article10", "").<PictureData>, Function(p) p.<Artikel>.Value = "A1201")
+        Assert.True(ConnectionsLeftOpen(10, "GetPicture", Fields.ToArray()) <= 0)
     End Sub
 
     <Fact>
@@ -42,6 +43,7 @@ Public Class ServiceTests
         Assert.Equal(New Byte() {37, 80, 68, 70}, Convert.FromBase64String(Invoice.<Factuur>.Value))
 
         Assert.Empty(Post("GetInvoice", "InvoiceNumber", "1199").<FactuurData>)
+        Assert.True(ConnectionsLeftOpen(10, "GetInvoice", "InvoiceNumber", "1101") <= 0)
     End Sub
 
 End Class
