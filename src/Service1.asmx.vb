@@ -18,6 +18,7 @@ Public Class Service1
     Const ISNOERROR = 2
     Const ISRAPPORTLINE = 3
 
+    Private Shared ReadOnly LogLock As New Object
     Private LogActies As Boolean
     Private LogFile As String = ""
     Private MyConnect As SDKConnect
@@ -1753,10 +1754,10 @@ Public Class Service1
 
                         OrdData.Artikel = DBSQL.sChar("orsrg.artcode")
                         OrdData.Omschrijving = DBSQL.sChar("orsrg.oms45")
-                        OrdData.Omschrijving = GetLongDescr(DBSQL.sChar("orsrg.artcode"))
+                        OrdData.Omschrijving = If(GetLongDescr(DBSQL.sChar("orsrg.artcode")), OrdData.Omschrijving)
 
                         OrdData.Aantal = DBSQL.dDouble("Aantal")
-                        OrdData.PrijsPS = DBSQL.dDouble("Totaal") / DBSQL.dDouble("Aantal")
+                        OrdData.PrijsPS = If(DBSQL.dDouble("Aantal") = 0, 0, DBSQL.dDouble("Totaal") / DBSQL.dDouble("Aantal"))
                         OrdData.PrijsRegel = DBSQL.dDouble("Totaal")
                         OrdData.Geleverd = Geleverd(DBSQL.sChar("orsrg.artcode"), Right(Space(6) & Debiteur, 6))
                         ReDim Preserve OrdDatas(nCtr)
@@ -2289,6 +2290,7 @@ Public Class Service1
 
         Catch e As Exception
             ResultMessage = e.Message
+            MyOrder.ReleaseComponent()
         End Try
     End Function
 
@@ -2481,7 +2483,7 @@ Public Class Service1
         Dim SQLquery As String
         Dim DBSQL As SDKQuery
 
-        GetLongDescr = CStr(False)
+        GetLongDescr = Nothing
 
         DBQ.InitializeSDKConnection(MyConnection)
 
@@ -2623,18 +2625,20 @@ ErrorHandler:
         Dim MakError As String = ""
 
         If LogActies = True Then
-            sw = System.IO.File.AppendText(LogFile)
+            SyncLock LogLock
+                sw = System.IO.File.AppendText(LogFile)
 
-            Select Case ShowAsError
-                Case 1
-                    MakError = " ***"
-                Case 2
-                    MakError = "    "
-                Case 3
-                    MakError = " ppp"
-            End Select
-            sw.WriteLine(Now & MakError & Space(Niveau * 3) & Actie)
-            sw.Close()
+                Select Case ShowAsError
+                    Case 1
+                        MakError = " ***"
+                    Case 2
+                        MakError = "    "
+                    Case 3
+                        MakError = " ppp"
+                End Select
+                sw.WriteLine(Now & MakError & Space(Niveau * 3) & Actie)
+                sw.Close()
+            End SyncLock
         End If
     End Sub
 
