@@ -64,7 +64,7 @@ Public Class Service1
     <WebMethod()> _
     Public Function HelloWorld() As String
         Check4Logging()
-        LogActie("Webservice says: Hello World", 1, 2)
+        LogActie("Webservice says: Hello World", 1, ISNOERROR)
         Return "Hello World"
     End Function
 
@@ -96,7 +96,7 @@ Public Class Service1
         Dim RecCnt As Long
 
         Check4Logging()
-        LogActie("Ophalen Debiteur data gestart.", 1, 2)
+        LogActie("Ophalen Debiteur data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -465,7 +465,7 @@ Public Class Service1
         Dim nCtr As Long
 
         Check4Logging()
-        LogActie("Ophalen Medewerkers gestart.", 1, 2)
+        LogActie("Ophalen Medewerkers gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -584,7 +584,7 @@ Public Class Service1
         art = Nothing
 
         Check4Logging()
-        LogActie("Ophalen Artikel data gestart.", 1, 2)
+        LogActie("Ophalen Artikel data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -1005,7 +1005,7 @@ Public Class Service1
         Dim nCtr As Long
 
         Check4Logging()
-        LogActie("Ophalen Assortiment data gestart.", 1, 2)
+        LogActie("Ophalen Assortiment data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -1050,7 +1050,7 @@ Public Class Service1
         Dim nCtr As Long
 
         Check4Logging()
-        LogActie("Ophalen Artikelgroep data gestart.", 1, 2)
+        LogActie("Ophalen Artikelgroep data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -1124,7 +1124,7 @@ Public Class Service1
         Dim nCtr As Long
 
         Check4Logging()
-        LogActie("Ophalen Plaatje data gestart.", 1, 2)
+        LogActie("Ophalen Plaatje data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -1213,7 +1213,7 @@ Public Class Service1
 
 
         Check4Logging()
-        LogActie("Ophalen Prijslijst data gestart.", 1, 2)
+        LogActie("Ophalen Prijslijst data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -1259,7 +1259,7 @@ Public Class Service1
 
 
         Check4Logging()
-        LogActie("Ophalen Prijslijst data gestart.", 1, 2)
+        LogActie("Ophalen Prijslijst data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -1374,7 +1374,7 @@ Public Class Service1
 
 
         Check4Logging()
-        LogActie("Ophalen PrijslijstValid data gestart.", 1, 2)
+        LogActie("Ophalen PrijslijstValid data gestart.", 1, ISNOERROR)
 
         ResultText = ""
         If Connected(ResultText) Then
@@ -1493,7 +1493,7 @@ Public Class Service1
         Dim ResultText As String = ""
 
         Check4Logging()
-        LogActie("Ophalen voorraad " & Article & " gestart.", 1, 2)
+        LogActie("Ophalen voorraad " & Article & " gestart.", 1, ISNOERROR)
 
         vrddatalist = Nothing
 
@@ -1568,7 +1568,7 @@ Public Class Service1
         Dim aantalord, aantalbest As Double
 
         Check4Logging()
-        LogActie("Ophalen voorraadextend " & Article & " gestart.", 1, 2)
+        LogActie("Ophalen voorraadextend " & Article & " gestart.", 1, ISNOERROR)
 
         vrddatalist = Nothing
 
@@ -1643,7 +1643,7 @@ Public Class Service1
         Dim ResultText As String = ""
 
         Check4Logging()
-        LogActie("Ophalen openstaande order voor " & Debiteur & " gestart.", 1, 2)
+        LogActie("Ophalen openstaande order voor " & Debiteur & " gestart.", 1, ISNOERROR)
 
         OrdData.Artikel = ""
 
@@ -1717,7 +1717,7 @@ Public Class Service1
         Dim ResultText As String = ""
 
         Check4Logging()
-        LogActie("Ophalen openstaande artikel voor " & Debiteur & " gestart.", 1, 2)
+        LogActie("Ophalen openstaande artikel voor " & Debiteur & " gestart.", 1, ISNOERROR)
 
         OrdData.Artikel = ""
 
@@ -1733,7 +1733,7 @@ Public Class Service1
                 ReDim Preserve OrdDatas(nCtr)
                 OrdDatas(nCtr) = OrdData
                 OrdData = Nothing
-                LogActie("Ophalen openstaande artikel voor " & Debiteur & " geen regels.", 1, 2)
+                LogActie("Ophalen openstaande artikel voor " & Debiteur & " geen regels.", 1, ISNOERROR)
             Else
 
                 DBQ.InitializeSDKConnection(MyConnection)
@@ -1767,7 +1767,7 @@ Public Class Service1
 
                         DBSQL.FetchNext()
                     Loop
-                    LogActie("Ophalen openstaande artikel voor " & Debiteur & " " & nCtr & " regels.", 1, 2)
+                    LogActie("Ophalen openstaande artikel voor " & Debiteur & " " & nCtr & " regels.", 1, ISNOERROR)
                 Else
                     LogActie(DBQ.ErrorSDKDBQuery, 1, ISERROR)
                 End If
@@ -1795,7 +1795,7 @@ Public Class Service1
         Dim ResultText As String = ""
 
         Check4Logging()
-        LogActie("Ophalen facturen van debiteur " & Debiteur & " gestart.", 1, 2)
+        LogActie("Ophalen facturen van debiteur " & Debiteur & " gestart.", 1, ISNOERROR)
 
         Fctr.Factuurnummer = ""
 
@@ -1876,7 +1876,7 @@ Public Class Service1
         Dim ResultText As String = ""
 
         Check4Logging()
-        LogActie("Ophalen factuur " & InvoiceNumber & " gestart.", 1, 2)
+        LogActie("Ophalen factuur " & InvoiceNumber & " gestart.", 1, ISNOERROR)
 
         Fctr.Factuurnummer = ""
 
@@ -1985,7 +1985,7 @@ Public Class Service1
         Dim ResultText As String = ""
 
         Check4Logging()
-        LogActie("Ophalen openstaande artikel voor " & Debiteur & " en artikel " & Artikel & " gestart.", 1, 2)
+        LogActie("Ophalen openstaande artikel voor " & Debiteur & " en artikel " & Artikel & " gestart.", 1, ISNOERROR)
 
         OrdData.Ordernr = ""
 
@@ -2001,7 +2001,7 @@ Public Class Service1
                 ReDim Preserve OrdDatas(nCtr)
                 OrdDatas(nCtr) = OrdData
                 OrdData = Nothing
-                LogActie("Ophalen openstaande artikel voor " & Debiteur & " Geen regels gevonden.", 1, 2)
+                LogActie("Ophalen openstaande artikel voor " & Debiteur & " Geen regels gevonden.", 1, ISNOERROR)
             Else
 
                 DBQ.InitializeSDKConnection(MyConnection)
@@ -2035,7 +2035,7 @@ Public Class Service1
 
                         DBSQL.FetchNext()
                     Loop
-                    LogActie("Ophalen openstaande artikel voor " & Debiteur & " " & nCtr & " regels gevonden.", 1, 2)
+                    LogActie("Ophalen openstaande artikel voor " & Debiteur & " " & nCtr & " regels gevonden.", 1, ISNOERROR)
                 Else
                     LogActie(DBQ.ErrorSDKDBQuery, 1, ISERROR)
                 End If
@@ -2063,7 +2063,7 @@ Public Class Service1
         Dim ResultText As String = ""
 
         Check4Logging()
-        LogActie("Ophalen orderstatus voor " & Ordernummer & " gestart.", 1, 2)
+        LogActie("Ophalen orderstatus voor " & Ordernummer & " gestart.", 1, ISNOERROR)
 
         StatusO.Ordernr = ""
 
@@ -2079,7 +2079,7 @@ Public Class Service1
                 ReDim Preserve StatusOs(nCtr)
                 StatusOs(nCtr) = StatusO
                 StatusO = Nothing
-                LogActie("Ophalen orderstatus " & Ordernummer & " Geen regels gevonden.", 1, 2)
+                LogActie("Ophalen orderstatus " & Ordernummer & " Geen regels gevonden.", 1, ISNOERROR)
             Else
 
                 DBQ.InitializeSDKConnection(MyConnection)
@@ -2122,7 +2122,7 @@ Public Class Service1
 
                         DBSQL.FetchNext()
                     Loop
-                    LogActie("Ophalen orderstatus voor " & Ordernummer & " " & nCtr & " regels gevonden.", 1, 2)
+                    LogActie("Ophalen orderstatus voor " & Ordernummer & " " & nCtr & " regels gevonden.", 1, ISNOERROR)
                 Else
                     LogActie(DBQ.ErrorSDKDBQuery, 1, ISERROR)
                 End If
@@ -2143,7 +2143,7 @@ Public Class Service1
     Public Function PostOrder(ByVal SOH As OrderKop, ByVal SOL() As OrderRegel) As OrderResponse
         Check4Logging()
 
-        LogActie("Verwerking van order gestart.", 1, 2)
+        LogActie("Verwerking van order gestart.", 1, ISNOERROR)
 
         Dim result As String = ""
         Dim response As New OrderResponse
@@ -2156,9 +2156,9 @@ Public Class Service1
                 response.Message = "ALL_OK"
                 response.Ordernummer = CurOrdNum
 
-                LogActie("Order voor debiteur '" & curdeb & "' referentie '" & SOH.Referentie & "' is aangemaaktmet ordernummer '" & CurOrdNum & "'.'", 3, 2)
+                LogActie("Order voor debiteur '" & curdeb & "' referentie '" & SOH.Referentie & "' is aangemaaktmet ordernummer '" & CurOrdNum & "'.'", 3, ISNOERROR)
             Else
-                LogActie(result, 3, 1)
+                LogActie(result, 3, ISERROR)
                 response.Message = result
                 response.Ordernummer = ""
             End If
@@ -2168,14 +2168,14 @@ Public Class Service1
             MyConnection = Nothing
             MyConnect = Nothing
 
-            LogActie("Verbinding met Globe verbroken.", 2, 2)
+            LogActie("Verbinding met Globe verbroken.", 2, ISNOERROR)
         Else
-            LogActie(result, 2, 1)
+            LogActie(result, 2, ISERROR)
             response.Message = result
             response.Ordernummer = ""
         End If
 
-        LogActie("Verwerking van order voltooid.", 1, 2)
+        LogActie("Verwerking van order voltooid.", 1, ISNOERROR)
 
         Return response
     End Function
@@ -2308,12 +2308,12 @@ Public Class Service1
         If Len(SQLSrv) = 0 Or Len(Admn) = 0 Then
             ResultMessage = "Connection to Globe failed. Current settings: " & SQLSrv & "/" & Admn & ". Check appsettings in web.config"
         Else
-            LogActie("Voor Sdk Connect (" & SQLSrv & "/" & Admn & ") gerealiseerd.", 2, 2)
+            LogActie("Voor Sdk Connect (" & SQLSrv & "/" & Admn & ") gerealiseerd.", 2, ISNOERROR)
             MyConnect = New SDKConnect
-            LogActie("Na Sdk Connect (" & SQLSrv & "/" & Admn & ") gerealiseerd.", 2, 2)
+            LogActie("Na Sdk Connect (" & SQLSrv & "/" & Admn & ") gerealiseerd.", 2, ISNOERROR)
             Dim MyReturn As String = MyConnect.ConnectDirect(SQLSrv, Admn, MyConnection)
             If MyReturn = 1000 Then
-                LogActie("Verbinding met Globe (" & SQLSrv & "/" & Admn & ") gerealiseerd.", 2, 2)
+                LogActie("Verbinding met Globe (" & SQLSrv & "/" & Admn & ") gerealiseerd.", 2, ISNOERROR)
 
                 Connected = True
                 ResultMessage = "Verbinding met Globe (" & SQLSrv & "/" & Admn & ") gerealiseerd."
@@ -2629,11 +2629,11 @@ ErrorHandler:
                 sw = System.IO.File.AppendText(LogFile)
 
                 Select Case ShowAsError
-                    Case 1
+                    Case ISERROR
                         MakError = " ***"
-                    Case 2
+                    Case ISNOERROR
                         MakError = "    "
-                    Case 3
+                    Case ISRAPPORTLINE
                         MakError = " ppp"
                 End Select
                 sw.WriteLine(Now & MakError & Space(Niveau * 3) & Actie)
