@@ -577,11 +577,11 @@ Public Class Service1
         Dim SQLConS As String
         Dim nCtr, nCtr1 As Long
 
-        Dim art As New AppSettingsReader
+        Dim SettingsReader As New AppSettingsReader
 
         Dim VrdCode As String = ""
-        VrdCode = art.GetValue("ArtikelCriteria", (VrdCode.GetType))
-        art = Nothing
+        VrdCode = SettingsReader.GetValue("ArtikelCriteria", (VrdCode.GetType))
+        SettingsReader = Nothing
 
         Check4Logging()
         LogActie("Ophalen Artikel data gestart.", 1, ISNOERROR)
@@ -2299,11 +2299,11 @@ Public Class Service1
         Dim Admn As String = ""
         Connected = False
 
-        Dim art As New AppSettingsReader
+        Dim SettingsReader As New AppSettingsReader
 
-        SQLSrv = art.GetValue("SQLServer", (SQLSrv.GetType))
-        Admn = art.GetValue("Administratie", (Admn.GetType))
-        art = Nothing
+        SQLSrv = SettingsReader.GetValue("SQLServer", (SQLSrv.GetType))
+        Admn = SettingsReader.GetValue("Administratie", (Admn.GetType))
+        SettingsReader = Nothing
 
         If Len(SQLSrv) = 0 Or Len(Admn) = 0 Then
             ResultMessage = "Connection to Globe failed. Current settings: " & SQLSrv & "/" & Admn & ". Check appsettings in web.config"
@@ -2529,10 +2529,10 @@ Public Class Service1
 
     Private Sub Check4Logging()
         Dim rnd As New Random(System.DateTime.Now.Millisecond)
-        Dim art As New AppSettingsReader
+        Dim SettingsReader As New AppSettingsReader
 
-        LogFile = art.GetValue("LogBestandsnaam", (LogFile.GetType))
-        art = Nothing
+        LogFile = SettingsReader.GetValue("LogBestandsnaam", (LogFile.GetType))
+        SettingsReader = Nothing
 
         If Len(LogFile) <> 0 Then
             Dim posit As Long
