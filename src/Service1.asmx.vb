@@ -1207,9 +1207,9 @@ Public Class Service1
         Dim nCtr As Long
 
         Dim ResultText As String = ""
-        Dim Prsent As New PrijslijstenDat
+        Dim PrsEntry As New PrijslijstenDat
 
-        Dim Prenty() As PrijslijstenDat
+        Dim PrsEntries() As PrijslijstenDat
 
 
         Check4Logging()
@@ -1226,12 +1226,12 @@ Public Class Service1
                 oDBSql.FetchFirst()
 
                 Do Until oDBSql.EOF
-                    Prsent = New PrijslijstenDat
-                    Prsent.Prijslijst = oDBSql.sChar("prijslijst")
-                    Prsent.Omschrijving = oDBSql.sChar("oms30_0")
+                    PrsEntry = New PrijslijstenDat
+                    PrsEntry.Prijslijst = oDBSql.sChar("prijslijst")
+                    PrsEntry.Omschrijving = oDBSql.sChar("oms30_0")
 
-                    ReDim Preserve Prenty(nCtr)
-                    Prenty(nCtr) = Prsent
+                    ReDim Preserve PrsEntries(nCtr)
+                    PrsEntries(nCtr) = PrsEntry
                     nCtr = nCtr + 1
 
                     oDBSql.FetchNext()
@@ -1239,7 +1239,7 @@ Public Class Service1
             End If
         End If
         DBQ = Nothing
-        Return Prenty
+        Return PrsEntries
     End Function
 
 
